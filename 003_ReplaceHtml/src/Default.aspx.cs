@@ -80,7 +80,7 @@ namespace ReplaceHtml
 			{
 				string [] locTempDir = Directory.GetFiles(Server.MapPath(directoryToSearch), searchPatterns[i]);
 				for(int j = 0; j < locTempDir.Length; j++)
-					if("*" + Path.GetExtension(locTempDir[j]) == searchPatterns[i])
+					if(String.Compare("*" + Path.GetExtension(locTempDir[j]), searchPatterns[i], true) == 0)
 						ddlAvailableFiles.Items.Add(new ListItem(locTempDir[j]));
 			}
 		}
@@ -146,7 +146,9 @@ namespace ReplaceHtml
 			}			
 	
 			// the start tag is searched from the end, the end tag from the beginning
-			int intStart = strHtml.LastIndexOf(this.txtFromTag.Text) + this.txtFromTag.Text.Length;
+			int intStart = strHtml.LastIndexOf(this.txtFromTag.Text);
+			if(intStart >= 0)
+				intStart += this.txtFromTag.Text.Length;
 			int intEnd = strHtml.IndexOf(this.txtToTag.Text);
 
 			// keep header and footer only for valid positions
@@ -160,13 +162,15 @@ namespace ReplaceHtml
 			else 
 				ViewState["CurrentFooter"] = "";
 
-			if(intEnd > 0 && intEnd < strHtml.Length)
+			if(intStart > 0 && intEnd - intStart > 0 && intEnd < strHtml.Length)
 				ViewState["CurrentFooter"] = strHtml.Substring(intEnd);
 			else 
 				ViewState["CurrentFooter"] = "";
 
 			if(intStart > 0 && intEnd - intStart > 0 && intEnd - intStart < strHtml.Length - intStart)
 				this.editorMain.Html = strHtml.Substring(intStart, intEnd - intStart);
+			else
+				this.editorMain.Html = "";
 
 			// suggest the current file name for saving
 			this.txtNewFileName.Text = Path.GetFileName(ddlAvailableFiles.SelectedItem.Value);
@@ -216,6 +220,7 @@ namespace ReplaceHtml
 			catch(Exception ex)
 			{
 				Response.Write("An error occured while saving. Error details: " + ex.Message);
+				return;
 			}	
 			
 			// clean garbage

@@ -48,6 +48,23 @@ namespace ReplaceHtml.Tests
 		}
 
 		[Fact]
+		public void AnEndTagBeforeTheStartTagLoadsNoRegionAndKeepsNoFooter()
+		{
+			string page = site.Post(Load(), "ddlAvailableFiles", site.PathOf("a.htm"), "txtFromTag", "<!--e-->", "txtToTag", "<!--s-->", "btnLoad", "Load");
+			Assert.Equal("", Site.Editor(page));
+			site.Post(page, "editorMain", "new", "txtNewFileName", "reversed.html", "btnSave", "Save");
+			Assert.Equal("<html><!--s-->old<!--s-->region<!--e-->footer<!--e-->new", File.ReadAllText(site.PathOf("reversed.html")));
+		}
+
+		[Fact]
+		public void AFailedSaveKeepsTheEdits()
+		{
+			string page = Save(new string('a', 300) + ".htm");
+			Assert.Contains("An error occured while saving.", page);
+			Assert.Equal("<b>edited</b>", Site.Editor(page));
+		}
+
+		[Fact]
 		public void AnEmptyFileNameSavesNothing()
 		{
 			int files = Directory.GetFiles(site.Folder).Length;
