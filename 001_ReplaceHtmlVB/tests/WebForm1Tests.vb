@@ -42,6 +42,21 @@ Public Class WebForm1Tests
 	End Sub
 
 	<Fact>
+	Public Sub AnEndTagBeforeTheStartTagLoadsNoRegionAndKeepsNoFooter()
+		Dim page As String = site.Post(Load(), "ddlAvailableFiles", site.PathOf("a.htm"), "txtFromTag", "<!--e-->", "txtToTag", "<!--s-->", "btnLoad", "Load")
+		Assert.Equal("", Site.Editor(page))
+		site.Post(page, "editorMain", "new", "txtNewFileName", "reversed.html", "btnSave", "Save")
+		Assert.Equal("<html><!--s-->old<!--s-->region<!--e-->footer<!--e-->new", File.ReadAllText(site.PathOf("reversed.html")))
+	End Sub
+
+	<Fact>
+	Public Sub AFailedSaveKeepsTheEdits()
+		Dim page As String = Save(New String("a"c, 300) & ".htm")
+		Assert.Contains("An error occured while saving.", page)
+		Assert.Equal("<b>edited</b>", Site.Editor(page))
+	End Sub
+
+	<Fact>
 	Public Sub AnEmptyFileNameSavesNothing()
 		Dim files As Integer = Directory.GetFiles(site.PageFolder).Length
 		Assert.DoesNotContain("not valid", Save(""))

@@ -83,7 +83,10 @@ Namespace ReplaceHtmlVB
 				Exit Sub
 			End Try
 
-			Dim textCut As Integer = content.LastIndexOf(Me.txtFromTag.Text) + Me.txtFromTag.Text.Length
+			Dim textCut As Integer = content.LastIndexOf(Me.txtFromTag.Text)
+			If textCut >= 0 Then
+				textCut += Me.txtFromTag.Text.Length
+			End If
 			Dim bottomCut As Integer = content.IndexOf(Me.txtToTag.Text)
 
 			If textCut > 0 AndAlso textCut < content.Length Then
@@ -98,7 +101,7 @@ Namespace ReplaceHtmlVB
 				Me.ViewState("CurrentFooter") = ""
 			End If
 
-			If bottomCut > 0 AndAlso bottomCut < content.Length Then
+			If textCut > 0 AndAlso bottomCut - textCut > 0 AndAlso bottomCut < content.Length Then
 				Me.ViewState("CurrentFooter") = content.Substring(bottomCut)
 			Else
 				Me.ViewState("CurrentFooter") = ""
@@ -106,6 +109,8 @@ Namespace ReplaceHtmlVB
 
 			If textCut > 0 AndAlso bottomCut - textCut > 0 AndAlso bottomCut - textCut < content.Length - textCut Then
 				Me.editorMain.Html = content.Substring(textCut, bottomCut - textCut)
+			Else
+				Me.editorMain.Html = ""
 			End If
 
 			Me.txtNewFileName.Text = System.IO.Path.GetFileName(ddlAvailableFiles.SelectedItem.Value)
@@ -140,6 +145,7 @@ Namespace ReplaceHtmlVB
 
 			Catch ex As Exception
 				Response.Write("An error occured while saving. Error details: " + ex.Message)
+				Exit Sub
 			End Try
 
 			Me.editorMain.Html = ""
