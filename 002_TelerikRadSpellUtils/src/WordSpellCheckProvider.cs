@@ -101,6 +101,12 @@ namespace Telerik.RadSpellUtils
 
 		private void CreateDocument()
 		{
+			// The document of the previous text is closed, so documents don't pile up in Word.
+			if (this.document != null)
+			{
+				object doNotSave = Word.WdSaveOptions.wdDoNotSaveChanges;
+				this.document.Close(ref doNotSave, ref this.missing, ref this.missing);
+			}
 			Word.Document newDoc = this.application.Documents.Add(ref this.missing, ref this.missing, ref this.missing, ref this.missing);
 			newDoc.LanguageDetected = false;
 			this.document = newDoc;

@@ -20,6 +20,11 @@ namespace Microsoft.Office.Interop.Word
 		wdSpellingNotInDictionary = 1
 	}
 
+	public enum WdSaveOptions
+	{
+		wdDoNotSaveChanges = 0
+	}
+
 	public class Options
 	{
 		public bool IgnoreMixedDigits = true;
@@ -109,6 +114,11 @@ namespace Microsoft.Office.Interop.Word
 		internal ApplicationClass Application;
 		internal string Text = "";
 		public bool LanguageDetected;
+
+		public void Close(ref object saveChanges, ref object originalFormat, ref object routeDocument)
+		{
+			Application.Documents.Remove(this);
+		}
 
 		public Range Content
 		{
