@@ -78,10 +78,10 @@ namespace ReplaceHtml
 			ddlAvailableFiles.Items.Clear();
 			for(int i = 0; i < searchPatterns.Length; i++)
 			{
-				string [] locTempDir = Directory.GetFiles(Server.MapPath(directoryToSearch), searchPatterns[i]);
-				for(int j = 0; j < locTempDir.Length; j++)
-					if(String.Compare("*" + Path.GetExtension(locTempDir[j]), searchPatterns[i], true) == 0)
-						ddlAvailableFiles.Items.Add(new ListItem(locTempDir[j]));
+				string [] fileNames = Directory.GetFiles(Server.MapPath(directoryToSearch), searchPatterns[i]);
+				for(int j = 0; j < fileNames.Length; j++)
+					if(String.Compare("*" + Path.GetExtension(fileNames[j]), searchPatterns[i], true) == 0)
+						ddlAvailableFiles.Items.Add(new ListItem(fileNames[j]));
 			}
 		}
 		#endregion
@@ -211,7 +211,7 @@ namespace ReplaceHtml
 				StreamWriter swFile = File.CreateText(Server.MapPath(directoryToSearch) + Path.DirectorySeparatorChar + strFileName);
 
 				// and just write in one shot
-				swFile.Write(strHeader.ToString() + editorMain.Html + strFooter.ToString());
+				swFile.Write(strHeader + editorMain.Html + strFooter);
 				swFile.Close();
 
 				// update the drop-down list
