@@ -53,12 +53,12 @@ Namespace ReplaceHtmlVB
 			Dim j As Integer
 			For j = 0 To searchPatterns.Length - 1
 				Dim fileNames As String() = Directory.GetFiles(Server.MapPath(directoryToSearch), searchPatterns(j))
-				Dim fileName As Integer
-				For fileName = 0 To fileNames.Length - 1
-					If "*" + System.IO.Path.GetExtension(fileNames(fileName)) = searchPatterns(j) Then
-						Me.ddlAvailableFiles.Items.Add(New System.Web.UI.WebControls.ListItem(fileNames(fileName)))
+				Dim fileIndex As Integer
+				For fileIndex = 0 To fileNames.Length - 1
+					If "*" + System.IO.Path.GetExtension(fileNames(fileIndex)) = searchPatterns(j) Then
+						Me.ddlAvailableFiles.Items.Add(New System.Web.UI.WebControls.ListItem(fileNames(fileIndex)))
 					End If
-				Next fileName
+				Next fileIndex
 			Next j
 		End Sub
 
@@ -83,32 +83,32 @@ Namespace ReplaceHtmlVB
 				Exit Sub
 			End Try
 
-			Dim textCut As Integer = content.LastIndexOf(Me.txtFromTag.Text)
-			If textCut >= 0 Then
-				textCut += Me.txtFromTag.Text.Length
+			Dim topCut As Integer = content.LastIndexOf(Me.txtFromTag.Text)
+			If topCut >= 0 Then
+				topCut += Me.txtFromTag.Text.Length
 			End If
 			Dim bottomCut As Integer = content.IndexOf(Me.txtToTag.Text)
 
-			If textCut > 0 AndAlso textCut < content.Length Then
-				Me.ViewState("CurrentHeader") = content.Substring(0, textCut)
+			If topCut > 0 AndAlso topCut < content.Length Then
+				Me.ViewState("CurrentHeader") = content.Substring(0, topCut)
 			Else
 				Me.ViewState("CurrentHeader") = ""
 			End If
 
-			If bottomCut - textCut > 0 AndAlso bottomCut - textCut < content.Length - textCut Then
+			If bottomCut - topCut > 0 AndAlso bottomCut - topCut < content.Length - topCut Then
 				Me.ViewState("CurrentFooter") = content.Substring(bottomCut)
 			Else
 				Me.ViewState("CurrentFooter") = ""
 			End If
 
-			If textCut > 0 AndAlso bottomCut - textCut > 0 AndAlso bottomCut < content.Length Then
+			If topCut > 0 AndAlso bottomCut - topCut > 0 AndAlso bottomCut < content.Length Then
 				Me.ViewState("CurrentFooter") = content.Substring(bottomCut)
 			Else
 				Me.ViewState("CurrentFooter") = ""
 			End If
 
-			If textCut > 0 AndAlso bottomCut - textCut > 0 AndAlso bottomCut - textCut < content.Length - textCut Then
-				Me.editorMain.Html = content.Substring(textCut, bottomCut - textCut)
+			If topCut > 0 AndAlso bottomCut - topCut > 0 AndAlso bottomCut - topCut < content.Length - topCut Then
+				Me.editorMain.Html = content.Substring(topCut, bottomCut - topCut)
 			Else
 				Me.editorMain.Html = ""
 			End If
@@ -131,14 +131,14 @@ Namespace ReplaceHtmlVB
 			End If
 
 			Try
-				Dim newFilePath As String = Server.MapPath(".") & System.IO.Path.DirectorySeparatorChar & Me.txtNewFileName.Text
+				Dim newFilePath As String = Server.MapPath(directoryToSearch) & System.IO.Path.DirectorySeparatorChar & Me.txtNewFileName.Text
 				If IsInSiteFolder(newFilePath) = False OrElse HasPageExtension(newFilePath) = False Then
 					Response.Write("The file name is not valid.")
 					Exit Sub
 				End If
 
 				Dim sw As StreamWriter = File.CreateText(newFilePath)
-				sw.Write(hdr.ToString & Me.editorMain.Html & ftr.ToString)
+				sw.Write(hdr & Me.editorMain.Html & ftr)
 				sw.Close()
 
 				InitFiles()
