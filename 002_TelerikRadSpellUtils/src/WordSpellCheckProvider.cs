@@ -107,9 +107,8 @@ namespace Telerik.RadSpellUtils
 				object doNotSave = Word.WdSaveOptions.wdDoNotSaveChanges;
 				this.document.Close(ref doNotSave, ref this.missing, ref this.missing);
 			}
-			Word.Document newDoc = this.application.Documents.Add(ref this.missing, ref this.missing, ref this.missing, ref this.missing);
-			newDoc.LanguageDetected = false;
-			this.document = newDoc;
+			this.document = this.application.Documents.Add(ref this.missing, ref this.missing, ref this.missing, ref this.missing);
+			this.document.LanguageDetected = false;
 		}
 
         [SuppressMessage("Microsoft.Globalization", "CA1303:DoNotPassLiteralsAsLocalizedParameters", MessageId = "Telerik.RadSpellUtils.WordSpellCheckProvider.SetDocumentText(System.String)")]
@@ -234,8 +233,7 @@ namespace Telerik.RadSpellUtils
 			for (int i = 0; i < suggestions.Count; i++)
 			{
                 // Suggestions are one-based too.
-                Word.SpellingSuggestion currentSuggestion = suggestions[i + 1];
-				resultSuggestions[i] = currentSuggestion.Name;
+				resultSuggestions[i] = suggestions[i + 1].Name;
 			}
 
 			return resultSuggestions;
@@ -246,10 +244,10 @@ namespace Telerik.RadSpellUtils
 			Word.Range range = word.Container;
 			// Goes into the IgnoreUppercase argument, so all-caps words are skipped unless
 			// CheckAllCaps is set.
-			object checkAllCapsObject = !CheckAllCaps;
+			object ignoreUppercase = !CheckAllCaps;
 			return range.GetSpellingSuggestions(
 				ref this.missing,
-				ref checkAllCapsObject,
+				ref ignoreUppercase,
 				ref this.missing,
 				ref this.missing,
 				ref this.missing,
@@ -265,11 +263,11 @@ namespace Telerik.RadSpellUtils
 
 		private Word.SpellingSuggestions GetSuggestionsForString(string word)
 		{
-			object checkAllCapsObject = !CheckAllCaps;
+			object ignoreUppercase = !CheckAllCaps;
 			return this.application.GetSpellingSuggestions(
 				word,
 				ref this.missing,
-				ref checkAllCapsObject,
+				ref ignoreUppercase,
 				ref this.missing,
 				ref this.missing,
 				ref this.missing,
